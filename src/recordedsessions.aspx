@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeFile="recordedsessions.aspx.vb" Inherits="admin_remotesessions_recordedsessions" EnableViewState="true" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="recordedsessions.aspx.vb" Inherits="admin_remotesessions_recordedsessions" EnableViewState="true" ViewStateEncryptionMode="Always" %>
 
 <!DOCTYPE html>
 
