@@ -17,6 +17,7 @@ Public Class PageTests
     ' Posts the page's hidden fields back with the event's target and argument and these other fields.
     Private Function PostBack(html As String, target As String, argument As String, ParamArray fields As String()) As HttpResponseMessage
         Dim form = Regex.Matches(html, "name=""(__\w+)"" id=""\w+"" value=""([^""]*)""").ToDictionary(Function(m) m.Groups(1).Value, Function(m) WebUtility.HtmlDecode(m.Groups(2).Value))
+        form(Regex.Match(html, "<select name=""([^""]+)""").Groups(1).Value) = ""
         form("__EVENTTARGET") = target
         form("__EVENTARGUMENT") = argument
         For i = 0 To fields.Length - 1 Step 2
@@ -39,7 +40,7 @@ Public Class PageTests
     End Function
 
     Private Function LayoutAction(html As String, value As String) As HttpResponseMessage
-        Return PostBack(html, "GridActionsComboBox", "", "GridActionsComboBox", value)
+        Return PostBack(html, "GridActionsComboBox", "", "GridActionsComboBox$Input", value)
     End Function
 
     <Fact>

@@ -67,7 +67,7 @@ End Class
 Friend Module ClientEvents
     ' Calls the page's own client handler with the members it uses; posts back unless it cancelled.
     Function ClientCall(control As Control, handler As String, text As String, value As String, argument As String) As String
-        control.Page.ClientScript.RegisterClientScriptBlock(GetType(ClientEvents), "radFire", "function radFire(h,t,v){var c=false;if(h)window[h]({findItemByValue:function(){return{close:function(){}}}}," &
+        control.Page.ClientScript.RegisterStartupScript(GetType(ClientEvents), "radFire", "function radFire(h,t,v){var c=false;if(h)window[h]({findItemByValue:function(){return{close:function(){}}}}," &
             "{get_item:function(){return{get_text:function(){return t},get_value:function(){return v}}},set_cancel:function(x){c=x}});return !c}", True)
         Return String.Format("if(radFire('{0}',{1},{2})){3}", handler, text, value, control.Page.ClientScript.GetPostBackEventReference(control, argument))
     End Function
@@ -122,7 +122,7 @@ Public Class RadComboBox
     Public Event SelectedIndexChanged(sender As Object, e As RadComboBoxSelectedIndexChangedEventArgs)
 
     Protected Overrides Sub Render(writer As HtmlTextWriter)
-        writer.Write("<select name=""" & UniqueID & """ onchange=""" & ClientCall(Me, OnClientSelectedIndexChanging, "this.options[this.selectedIndex].text", "this.value", "") &
+        writer.Write("<select name=""" & UniqueID & "$Input"" onchange=""" & ClientCall(Me, OnClientSelectedIndexChanging, "this.options[this.selectedIndex].text", "this.value", "") &
                      ";else this.selectedIndex=" & SelectedIndex & """>")
         For i = 0 To Items.Count - 1
             writer.Write("<option value=""" & Items(i).Value & """" & If(i = SelectedIndex, " selected", "") & ">" & HttpUtility.HtmlEncode(Items(i).Text) & "</option>")
@@ -131,7 +131,7 @@ Public Class RadComboBox
     End Sub
 
     Public Sub RaisePostBackEvent(eventArgument As String) Implements IPostBackEventHandler.RaisePostBackEvent
-        Dim value = Page.Request.Form(UniqueID)
+        Dim value = Page.Request.Form(UniqueID & "$Input")
         SelectedIndex = Items.FindIndex(Function(item) item.Value = value)
         RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs With {.Value = value})
     End Sub
