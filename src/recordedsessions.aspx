@@ -181,9 +181,9 @@
         
         </MasterTableView>
                 
-        <GridFilterMenu Skin="Metro" EnableTheming="True">
+        <FilterMenu Skin="Metro" EnableTheming="True">
            <CollapseAnimation Duration="200" Type="OutQuint" />
-        </GridFilterMenu>  
+        </FilterMenu>  
         </telerik:RadGrid>   
     <div style="margin-top: 8px;">
     <div id="GridActions" style="display:inline;" runat="server">

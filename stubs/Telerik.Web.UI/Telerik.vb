@@ -197,7 +197,7 @@ Public Class RadGrid
     Public ReadOnly Property MasterTableView As New GridTableView
     Public Property ClientSettings As ITemplate
     Public Property GroupingSettings As ITemplate
-    Public Property GridFilterMenu As ITemplate
+    Public Property FilterMenu As ITemplate
     Public Event NeedDataSource(sender As Object, e As EventArgs)
     Public Event ItemCommand(sender As Object, e As GridCommandEventArgs)
     Private rowCount, pageCount As Integer
